@@ -181,12 +181,12 @@ Public Class FormCONVUTMGEO
 
         ModuleCONVUTMGEO.K_MICREG.SetValue("VXIDATUM", IDATUM, RegistryValueKind.DWord)
         ModuleCONVUTMGEO.K_MICREG.SetValue("VXIMC", IMC, RegistryValueKind.DWord)
-        ModuleCONVUTMGEO.K_MICREG.SetValue("VXEW", IEW, RegistryValueKind.DWord)
+        ModuleCONVUTMGEO.K_MICREG.SetValue("VXIEW", IEW, RegistryValueKind.DWord)
         ModuleCONVUTMGEO.K_MICREG.SetValue("VXIHE", IHE, RegistryValueKind.DWord)
 
         ModuleCONVUTMGEO.K_MICREG.SetValue("VXIARQU", IARQU, RegistryValueKind.DWord)
         ModuleCONVUTMGEO.K_MICREG.SetValue("VXISEP", ISEP, RegistryValueKind.DWord)
-        ModuleCONVUTMGEO.K_MICREG.SetValue("VXEXT", IEXT, RegistryValueKind.DWord)
+        ModuleCONVUTMGEO.K_MICREG.SetValue("VXIEXT", IEXT, RegistryValueKind.DWord)
         ModuleCONVUTMGEO.K_MICREG.SetValue("VXIARQG", IARQG, RegistryValueKind.DWord)
         ModuleCONVUTMGEO.K_MICREG.Close()
     End Sub
@@ -709,7 +709,7 @@ Public Class FormCONVUTMGEO
         XLARGDEC = (XGLAT + XMLAT / 60 + XSLAT / 3600) * XSINLAT
         XLONGDEC = (XGLON + XMLON / 60 + XSLON / 3600) * XSINLON
 
-        FUSO = CInt(Fix(XLONGDEC / 6) * 6 + 3)
+        FUSO = CInt(Int(XLONGDEC / 6) * 6 + 3)
         MC = CInt(Fix(FUSO / 6) + 31)
         FUSOX = FUSO
         MCX = CInt(Fix(FUSOX / 6) + 31)
