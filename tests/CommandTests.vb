@@ -62,6 +62,7 @@ Public Class CommandTests
     <Fact>
     Public Sub MarcarAddsTheComputedPointToTheDrawing()
         Dim console = New IO.StringWriter()
+        Dim standardOut = System.Console.Out
         System.Console.SetOut(console)
         Try
             RunCommand(AddressOf ToGeographicForm,
@@ -74,7 +75,7 @@ Public Class CommandTests
                        End Function,
                        AddressOf Sair(Of FormCONVUTMGEO))
         Finally
-            System.Console.SetOut(New IO.StreamWriter(System.Console.OpenStandardOutput()) With {.AutoFlush = True})
+            System.Console.SetOut(standardOut)
         End Try
         Assert.Contains("(575819.517,9442707.661,0.000)", console.ToString())
     End Sub
