@@ -140,6 +140,7 @@ Public Class FormCONVGEOUTM
             FormCONVGEOUTM = New FormCONVUTMGEO
 
             Bricscad.ApplicationServices.Application.ShowModalDialog(FormCONVGEOUTM)
+            FormCONVGEOUTM.Dispose()
         End If
 
     End Sub
@@ -607,10 +608,10 @@ Public Class FormCONVGEOUTM
         Dim VVLAT As Double
         Dim VVLONG As Double
 
-        ' The sign of the whole angle is taken from the degree part, while minutes and seconds are
+        ' The sign of the whole angle is taken from the hemisphere, while minutes and seconds are
         ' added as magnitudes.
-        VVLAT = (Math.Abs(GRAUB) + ((MINB / 60) + (SEGB / 3600))) * Math.Sign(GRAUB)
-        VVLONG = (Math.Abs(GRAUL) + ((MINL / 60) + (SEGL / 3600))) * Math.Sign(GRAUL)
+        VVLAT = (Math.Abs(GRAUB) + ((MINB / 60) + (SEGB / 3600))) * SINAL
+        VVLONG = (Math.Abs(GRAUL) + ((MINL / 60) + (SEGL / 3600))) * SINAL1
 
         Dim VVLAT1 As Double = VVLAT
         Dim VVLONG1 As Double = VVLONG
@@ -803,7 +804,7 @@ Public Class FormCONVGEOUTM
                  (AA5 * Math.Cos(8 * LASTG) * Math.Sinh(8 * ETALG)) +
                  (AA6 * Math.Cos(10 * LASTG) * Math.Sinh(10 * ETALG)) +
                  (AA7 * Math.Cos(12 * LASTG) * Math.Sinh(12 * ETALG)) +
-                 (AA7 * Math.Cos(14 * LASTG) * Math.Sinh(14 * ETALG)))
+                 (AA8 * Math.Cos(14 * LASTG) * Math.Sinh(14 * ETALG)))
 
         ' XUT is the distance from the central meridian and XUV the distance from the equator,
         ' both in metres.
@@ -1227,7 +1228,7 @@ Public Class FormCONVGEOUTM
         If Math.Round(Seg, 5) >= 60 Then
             Seg = 60 - Math.Round(Seg, 5)
             Min = Min + 1
-            If Min + 1 >= 60 Then
+            If Min >= 60 Then
                 Min = Min - 60
                 Gra = Gra + 1
             End If
@@ -1286,11 +1287,10 @@ Public Class FormCONVGEOUTM
     End Function
 
     ''' <summary>
-    ''' Uses ln((1 + x) / (1 - x)) / 2 written through 1 / x. The argument must lie strictly between
-    ''' -1 and 1. At 0, 1 / x is infinite and the result is NaN.
+    ''' Uses ln((1 + x) / (1 - x)) / 2. The argument must lie strictly between -1 and 1.
     ''' </summary>
     Public Function ATanH(ByVal value As Double) As Double
-        ATanH = Math.Log((1 / value + 1) / (1 / value - 1)) / 2
+        ATanH = Math.Log((1 + value) / (1 - value)) / 2
     End Function
 
     ''' <summary>

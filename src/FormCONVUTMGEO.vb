@@ -225,7 +225,7 @@ Public Class FormCONVUTMGEO
         OpenFileDialog1.DefaultExt = XEXT
         OpenFileDialog1.Filter = "Arquivos |*.TXT"
 
-        OpenFileDialog1.ShowDialog()
+        If OpenFileDialog1.ShowDialog() <> DialogResult.OK Then Exit Sub
         XARQ = OpenFileDialog1.FileName
 
         RTCONV.Text = vbCrLf
@@ -247,8 +247,8 @@ Public Class FormCONVUTMGEO
             ' Only the comma is used as a separator, which is the single choice ComboBox6 offers.
             vv = XLINHAENT.Split(New String() {","}, StringSplitOptions.None)
             VVPT = vv(0)
-            ' A line with no comma writes nothing to the output.
-            If vv.Length > 1 Then
+            ' A line with fewer than two commas writes nothing to the output.
+            If vv.Length > 2 Then
                 If IARQU = 0 Then
                     VVUTMX = vv(1)
                     VVUTMY = vv(2)
@@ -805,7 +805,7 @@ Public Class FormCONVUTMGEO
         If Math.Round(S, 5) >= 60 Then
             S = 60 - Math.Round(S, 5)
             M = M + 1
-            If M + 1 >= 60 Then M = M - 60 : G = G + 1
+            If M >= 60 Then M = M - 60 : G = G + 1
         End If
         DEGGMS = (G + M / 100 + S / 10000) * i
     End Function
@@ -828,11 +828,11 @@ Public Class FormCONVUTMGEO
     End Function
 
     ''' <summary>
-    ''' For a nonzero value this equals ½·ln((1+value)/(1−value)). For example, 0.5 gives about
+    ''' This equals ½·ln((1+value)/(1−value)). For example, 0.5 gives about
     ''' 0.5493.
     ''' </summary>
     Public Function ATanH(value As Double) As Double
-        ATanH = Math.Log((1 / value + 1) / (1 / value - 1)) / 2
+        ATanH = Math.Log((1 + value) / (1 - value)) / 2
     End Function
     Public Function ASinH(value As Double) As Double
         ASinH = Math.Log(value + Math.Sqrt(value * value + 1))

@@ -37,6 +37,15 @@ Public Class ConversionTests
                    Function()
                        Assert.Contains("LATITUDE.. = 22°52'31.358""N", form.RTCONV.Text)
                        Assert.Contains("= 22.87537713", form.RTCONV.Text)
+                       ' On the equator itself.
+                       form.TXTUTMY.Text = "0"
+                       Click(form.CMDCALCULA)
+                       Return True
+                   End Function,
+                   AddressOf CloseMessage,
+                   Function()
+                       Assert.Contains("LONGITUDE = 42°38'36.403""W", form.RTCONV.Text)
+                       Assert.Contains("= -42.64344529", form.RTCONV.Text)
                        Click(form.CMDSAIR)
                        Return True
                    End Function)
@@ -51,8 +60,8 @@ Public Class ConversionTests
         Directory.CreateDirectory(folder)
         Dim file1A = Path.Combine(folder, "pontos.txt")
         Dim file1B = Path.Combine(folder, "pontos1b.txt")
-        File.WriteAllLines(file1A, {"P1,762300,7468000", "*P2,762300,7468000", "SEM VIRGULA", "P3,500000,7400000,10.5"})
-        File.WriteAllLines(file1B, {"P1,7468000,762300", "*P2,7468000,762300", "SEM VIRGULA", "P3,7400000,500000,10.5"})
+        File.WriteAllLines(file1A, {"P1,762300,7468000", "*P2,762300,7468000", "SEM VIRGULA", "SO X,762300", "P3,500000,7400000,10.5"})
+        File.WriteAllLines(file1B, {"P1,7468000,762300", "*P2,7468000,762300", "SEM VIRGULA", "SO Y,7468000", "P3,7400000,500000,10.5"})
         Dim decimal2A = {"P1,-42.44345199,-22.87537713", "P3,-45.00000000,-23.51019472,10.5"}
         Dim cases = {
             (file1A, 0, {"P1,42°26'36.427""W,22°52'31.358""S", "P3,45°0'00.000""W,23°30'36.701""S,10.5"}),
@@ -61,7 +70,14 @@ Public Class ConversionTests
             (file1A, 3, {"P1,-22.87537713,-42.44345199", "P3,-23.51019472,-45.00000000,10.5"}),
             (file1B, 2, decimal2A)}
         Dim form As FormCONVUTMGEO = Nothing
-        Dim steps As New List(Of Func(Of Boolean))
+        ' Cancelling the dialog, with no file remembered yet, converts nothing.
+        Dim steps As New List(Of Func(Of Boolean)) From {
+            Function()
+                Dim first = Shown(Of FormCONVUTMGEO)()
+                If first IsNot Nothing Then Click(first.CMDSELECIONA)
+                Return first IsNot Nothing
+            End Function,
+            Function() PickFile(Nothing)}
         For Each c In cases
             Dim input = c.Item1
             steps.Add(Function()
@@ -92,31 +108,46 @@ Public Class ConversionTests
     <Fact>
     Public Sub GeographicToUtmInBothHemispheres()
         Dim geo As FormCONVGEOUTM = Nothing
-        RunCommand(AddressOf ToGeographicForm,
-                   AddressOf Calcular(Of FormCONVGEOUTM),
-                   Function()
-                       geo = Shown(Of FormCONVGEOUTM)()
-                       If geo Is Nothing OrElse geo.TXTUTMX.Text = "" Then Return False
-                       ' The form's sample: 38°18'57.660" W, 5°2'29.430" S, SIRGAS2000.
-                       Assert.Equal("575819.517", geo.TXTUTMX.Text)
-                       Assert.Equal("9442707.661", geo.TXTUTMY.Text)
-                       Assert.Contains("UTM X  = 575819.517", geo.RTCONV.Text)
-                       Assert.Contains("UTM Y  = 9442707.661", geo.RTCONV.Text)
-                       geo.TXTLOG.Text = "10" : geo.TXTLOM.Text = "0" : geo.TXTLOS.Text = "0"
-                       geo.TXTLAG.Text = "45" : geo.TXTLAM.Text = "0" : geo.TXTLAS.Text = "0"
-                       geo.ComboBox5.SelectedIndex = 0
-                       geo.ComboBox6.SelectedIndex = 0
-                       geo.ComboBox2.SelectedIndex = 2
-                       Click(geo.CMDCALCULA)
-                       Return True
-                   End Function,
-                   Function()
-                       If geo.TXTUTMX.Text = "575819.517" Then Return False
-                       Assert.Equal("578815.303", geo.TXTUTMX.Text)
-                       Assert.Equal("4983436.768", geo.TXTUTMY.Text)
-                       Click(geo.CMDSAIR)
-                       Return True
-                   End Function)
+        Dim steps As New List(Of Func(Of Boolean)) From {
+            AddressOf ToGeographicForm,
+            AddressOf Calcular(Of FormCONVGEOUTM),
+            Function()
+                geo = Shown(Of FormCONVGEOUTM)()
+                If geo Is Nothing OrElse geo.TXTUTMX.Text = "" Then Return False
+                ' The form's sample: 38°18'57.660" W, 5°2'29.430" S, SIRGAS2000.
+                Assert.Equal("575819.517", geo.TXTUTMX.Text)
+                Assert.Equal("9442707.661", geo.TXTUTMY.Text)
+                Assert.Contains("UTM X  = 575819.517", geo.RTCONV.Text)
+                Assert.Contains("UTM Y  = 9442707.661", geo.RTCONV.Text)
+                geo.TXTLOG.Text = "10" : geo.TXTLOM.Text = "0" : geo.TXTLOS.Text = "0"
+                geo.ComboBox5.SelectedIndex = 0
+                geo.ComboBox2.SelectedIndex = 2
+                Return True
+            End Function}
+        ' WGS-84 at 10°0'0" E: 45° N, then less than one degree south, where the minutes keep the
+        ' hemisphere's sign, then the equator itself.
+        Dim cases = {("45", "0", 0, "578815.303", "4983436.768"),
+                     ("0", "30", 1, "611276.441", "9944726.488"),
+                     ("0", "0", 0, "611280.651", "0.000")}
+        Dim before = "575819.517"
+        For Each c In cases
+            Dim previous = before
+            steps.Add(Function()
+                          geo.TXTLAG.Text = c.Item1 : geo.TXTLAM.Text = c.Item2 : geo.TXTLAS.Text = "0"
+                          geo.ComboBox6.SelectedIndex = c.Item3
+                          Click(geo.CMDCALCULA)
+                          Return True
+                      End Function)
+            steps.Add(Function()
+                          If geo.TXTUTMX.Text = previous Then Return False
+                          Assert.Equal(c.Item4, geo.TXTUTMX.Text)
+                          Assert.Equal(c.Item5, geo.TXTUTMY.Text)
+                          Return True
+                      End Function)
+            before = c.Item4
+        Next
+        steps.Add(AddressOf Sair(Of FormCONVGEOUTM))
+        RunCommand(steps.ToArray())
     End Sub
 
     <Fact>

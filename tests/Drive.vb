@@ -49,8 +49,15 @@ Friend Module Drive
         Return Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible AndAlso f IsNot other)
     End Function
 
+    ''' <summary>Mono keeps what a posted call throws for EndInvoke, so it is handed on here.</summary>
     Public Sub Click(button As Button)
-        button.BeginInvoke(New Action(AddressOf button.PerformClick))
+        button.BeginInvoke(New Action(Sub()
+                                          Try
+                                              button.PerformClick()
+                                          Catch ex As Exception
+                                              Application.OnThreadException(ex)
+                                          End Try
+                                      End Sub))
     End Sub
 
     ''' <summary>Sets a ComboBox whose change opens a modal dialog.</summary>
@@ -90,10 +97,14 @@ Friend Module Drive
         Return box IsNot Nothing
     End Function
 
-    ''' <summary>A step that types the file name into the open file dialog and opens it.</summary>
+    ''' <summary>
+    ''' A step that types the file name into the open file dialog and opens it, or cancels the
+    ''' dialog when the name is Nothing.
+    ''' </summary>
     Public Function PickFile(path As String) As Boolean
         Dim dialog = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Visible AndAlso f.GetType().Name = "DialogForm")
         If dialog Is Nothing Then Return False
+        If path Is Nothing Then Click(dialog.Controls.OfType(Of Button)().First(Function(b) b.Text = "Cancel")) : Return True
         dialog.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = path
         Click(dialog.Controls.OfType(Of Button)().First(Function(b) b.Text = "Open"))
         Return True
