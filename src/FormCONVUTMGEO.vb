@@ -348,17 +348,13 @@ Public Class FormCONVUTMGEO
         Dim XLETM As Double
         Dim SINALTM As Integer
         Dim XHEMIS As Integer
-        Dim PKTG As Double
-        Dim RAIXQTG As Double
-        Dim RAIZEQRV As Double
-        Dim NRAIZ As Double
-        Dim N0 As Double
-        Dim NR0 As Double
+        Dim SEMIEIXOMAIOR As Double
+        Dim SEMIEIXOMENOR As Double
+        Dim EXCENTRICIDADE As Double
         Dim K0 As Double
-        Dim EBARQ As Double
         Dim E0 As Double
-        Dim KAPA2 As Double
-        Dim KAPA3 As Double
+        Dim XN As Double
+        Dim RAIORETIFICANTE As Double
         Dim ALFA1 As Double
         Dim ALFA2 As Double
         Dim ALFA3 As Double
@@ -370,32 +366,32 @@ Public Class FormCONVUTMGEO
         Dim XETATM As Double
         Dim XKSII As Double
         Dim XETA As Double
-        Dim IERAD As Double
-        Dim XFI1 As Double
-        Dim IERAD1 As Double
+        Dim XTAO As Double
+        Dim XDLONRAD As Double
+        Dim XTAO1 As Double
         Dim XEETA As Double
         Dim XFIN As Double
         Dim XFIN1 As Double
-        Dim IERAD2 As Double
+        Dim XTAO2 As Double
         Dim XEETA1 As Double
         Dim XFIN2 As Double
         Dim XFIN3 As Double
-        Dim IERAD3 As Double
+        Dim XTAO3 As Double
         Dim XFIN4 As Double
         Dim XFIN5 As Double
-        Dim IERAD4 As Double
+        Dim XTAO4 As Double
         Dim XFIN6 As Double
         Dim XFIN7 As Double
-        Dim IERAD5 As Double
+        Dim XTAO5 As Double
         Dim XFIN8 As Double
         Dim XFIN9 As Double
-        Dim IERAD6 As Double
+        Dim XTAO6 As Double
         Dim XFIN10 As Double
         Dim XFIN11 As Double
-        Dim IERAD7 As Double
+        Dim XTAO7 As Double
         Dim XFIN12 As Double
         Dim XFIN13 As Double
-        Dim IERAD8 As Double
+        Dim XTAO8 As Double
         Dim XDLONDEG As Double
         Dim XLATDEG1 As Double
         Dim XLATDEG2 As Double
@@ -406,9 +402,7 @@ Public Class FormCONVUTMGEO
         Dim XLATDEG7 As Double
         Dim XLATABS As Double
         Dim XLATDEC As Double
-        Dim XLARGDEG As Double
         Dim XLONGDEG As Double
-        Dim BARBDEG As Double
         Dim IGRAULAT As Integer
         Dim IMINLAT As Integer
         Dim XSEGLAT As Double
@@ -441,116 +435,111 @@ Public Class FormCONVUTMGEO
         ' 3 SIRGAS2000
         ' CONSTANTES GEODESICAS
         If XIDATUM = 0 Then
-            PKTG = 6378160 'SEMI-EIXO MAIOR
-            RAIXQTG = 6356774.71919531 'SEMI-EIXO MENOR
+            SEMIEIXOMAIOR = 6378160 'SEMI-EIXO MAIOR
+            SEMIEIXOMENOR = 6356774.71919531 'SEMI-EIXO MENOR
         End If
 
         If XIDATUM = 1 Then
-            PKTG = 6378388 'SEMI-EIXO MAIOR
-            RAIXQTG = 6356911.94612795 'SEMI-EIXO MENOR
+            SEMIEIXOMAIOR = 6378388 'SEMI-EIXO MAIOR
+            SEMIEIXOMENOR = 6356911.94612795 'SEMI-EIXO MENOR
         End If
 
         If XIDATUM = 2 Then
-            PKTG = 6378137 'SEMI-EIXO MAIOR
-            RAIXQTG = 6356752.31424518 'SEMI-EIXO MENOR 'WGS84
+            SEMIEIXOMAIOR = 6378137 'SEMI-EIXO MAIOR
+            SEMIEIXOMENOR = 6356752.31424518 'SEMI-EIXO MENOR 'WGS84
         End If
 
         If XIDATUM = 3 Then
-            PKTG = 6378137 'SEMI-EIXO MAIOR
-            RAIXQTG = 6356752.31414036 'SEMI-EIXO MENOR  SIRGAS2000
+            SEMIEIXOMAIOR = 6378137 'SEMI-EIXO MAIOR
+            SEMIEIXOMENOR = 6356752.31414036 'SEMI-EIXO MENOR  SIRGAS2000
         End If
 
         ' EXCENTRICIDADE
-        RAIZEQRV = Math.Sqrt(1 - (RAIXQTG / PKTG) ^ 2)
-        NRAIZ = RAIZEQRV
-        ' PARAMETROS DE VALOR ZERO
-        N0 = 0
+        EXCENTRICIDADE = Math.Sqrt(1 - (SEMIEIXOMENOR / SEMIEIXOMAIOR) ^ 2)
         ' ESCALA DA PROJECAO
-        NR0 = 0.9996
-        K0 = NR0
-        EBARQ = (1 - Math.Sqrt(1 - RAIZEQRV * RAIZEQRV)) / (1 + Math.Sqrt(1 - RAIZEQRV * RAIZEQRV))
+        K0 = 0.9996
         E0 = 500000
 
-        ' KAPA2 is the third flattening (a−b)/(a+b), about 0.0016792 for WGS-84. KAPA3 is the
-        ' rectifying radius, about 6367449.15 m for the same axes. Every later scale depends on
+        ' XN is the third flattening (a−b)/(a+b), about 0.0016792 for WGS-84. RAIORETIFICANTE is
+        ' the rectifying radius, about 6367449.15 m for the same axes. Every later scale depends on
         ' these two values.
-        KAPA2 = (PKTG - RAIXQTG) / (PKTG + RAIXQTG)
-        KAPA3 = PKTG / (1 + KAPA2) * (1 + KAPA2 ^ 2 / 4 + KAPA2 ^ 4 / 64 + KAPA2 ^ 6 / 256 + 25 * KAPA2 ^ 8 / 16384 + 49 * KAPA2 ^ 10 / 65536)
+        XN = (SEMIEIXOMAIOR - SEMIEIXOMENOR) / (SEMIEIXOMAIOR + SEMIEIXOMENOR)
+        RAIORETIFICANTE = SEMIEIXOMAIOR / (1 + XN) * (1 + XN ^ 2 / 4 + XN ^ 4 / 64 + XN ^ 6 / 256 + 25 * XN ^ 8 / 16384 + 49 * XN ^ 10 / 65536)
 
         'ALFAS E FUNCOES PARA O CALCULO
-        ALFA1 = 0.5 * KAPA2 - 0.6666666666666666 * KAPA2 ^ 2 + 0.3854166666666667 * KAPA2 ^ 3 - 0.002777777777777778 * KAPA2 ^ 4 - 0.158203125 * KAPA2 ^ 5 + 0.15905919312169312 * KAPA2 ^ 6 - 0.13967600343088624 * KAPA2 ^ 7 + 0.11728137696050643 * KAPA2 ^ 8 - 0.07564682993845204 * KAPA2 ^ 9 + 0.031220110524583594 * KAPA2 ^ 10
+        ALFA1 = 0.5 * XN - 0.6666666666666666 * XN ^ 2 + 0.3854166666666667 * XN ^ 3 - 0.002777777777777778 * XN ^ 4 - 0.158203125 * XN ^ 5 + 0.15905919312169312 * XN ^ 6 - 0.13967600343088624 * XN ^ 7 + 0.11728137696050643 * XN ^ 8 - 0.07564682993845204 * XN ^ 9 + 0.031220110524583594 * XN ^ 10
 
-        ALFA2 = 0.020833333333333332 * KAPA2 ^ 2 + 0.06666666666666667 * KAPA2 ^ 3 - 0.3034722222222222 * KAPA2 ^ 4 + 0.4380952380952381 * KAPA2 ^ 5 - 0.2890188388723545 * KAPA2 ^ 6 + 0.04285796957671958 * KAPA2 ^ 7 + 0.07104472954787625 * KAPA2 ^ 8 - 0.0825257127682723 * KAPA2 ^ 9 + 0.10655334542825998 * KAPA2 ^ 10
+        ALFA2 = 0.020833333333333332 * XN ^ 2 + 0.06666666666666667 * XN ^ 3 - 0.3034722222222222 * XN ^ 4 + 0.4380952380952381 * XN ^ 5 - 0.2890188388723545 * XN ^ 6 + 0.04285796957671958 * XN ^ 7 + 0.07104472954787625 * XN ^ 8 - 0.0825257127682723 * XN ^ 9 + 0.10655334542825998 * XN ^ 10
 
-        ALFA3 = 0.035416666666666666 * KAPA2 ^ 3 - 0.04404761904761905 * KAPA2 ^ 4 - 0.046651785714285715 * KAPA2 ^ 5 + 0.06138668430335097 * KAPA2 ^ 6 + 0.15952069210207231 * KAPA2 ^ 7 - 0.3639893916847042 * KAPA2 ^ 8 + 0.26628241074442655 * KAPA2 ^ 9 - 0.04074740799829801 * KAPA2 ^ 10
+        ALFA3 = 0.035416666666666666 * XN ^ 3 - 0.04404761904761905 * XN ^ 4 - 0.046651785714285715 * XN ^ 5 + 0.06138668430335097 * XN ^ 6 + 0.15952069210207231 * XN ^ 7 - 0.3639893916847042 * XN ^ 8 + 0.26628241074442655 * XN ^ 9 - 0.04074740799829801 * XN ^ 10
 
-        ALFA4 = 0.02726314484126984 * KAPA2 ^ 4 - 0.021825396825396824 * KAPA2 ^ 5 - 0.11439745921516754 * KAPA2 ^ 6 + 0.1869933461600128 * KAPA2 ^ 7 + 0.042295589017865495 * KAPA2 ^ 8 - 0.24099671496199274 * KAPA2 ^ 9 - 0.017036401873367607 * KAPA2 ^ 10
+        ALFA4 = 0.02726314484126984 * XN ^ 4 - 0.021825396825396824 * XN ^ 5 - 0.11439745921516754 * XN ^ 6 + 0.1869933461600128 * XN ^ 7 + 0.042295589017865495 * XN ^ 8 - 0.24099671496199274 * XN ^ 9 - 0.017036401873367607 * XN ^ 10
 
-        ALFA5 = 0.02841641865079365 * KAPA2 ^ 5 - 0.027268468414301746 * KAPA2 ^ 6 - 0.1253518412047058 * KAPA2 ^ 7 + 0.1838313515830877 * KAPA2 ^ 8 + 0.20204924280973116 * KAPA2 ^ 9 - 0.5153270518502853 * KAPA2 ^ 10
+        ALFA5 = 0.02841641865079365 * XN ^ 5 - 0.027268468414301746 * XN ^ 6 - 0.1253518412047058 * XN ^ 7 + 0.1838313515830877 * XN ^ 8 + 0.20204924280973116 * XN ^ 9 - 0.5153270518502853 * XN ^ 10
 
-        ALFA6 = 0.03233083094085698 * KAPA2 ^ 6 - 0.031533210231126894 * KAPA2 ^ 7 - 0.17070029912733595 * KAPA2 ^ 8 + 0.2501531511367821 * KAPA2 ^ 9 + 0.3279611048084538 * KAPA2 ^ 10
-        ALFA7 = 0.03973552796306703 * KAPA2 ^ 7 - 0.03993272440972094 * KAPA2 ^ 8 - 0.23917275861375797 * KAPA2 ^ 9 + 0.34215442318796035 * KAPA2 ^ 10
+        ALFA6 = 0.03233083094085698 * XN ^ 6 - 0.031533210231126894 * XN ^ 7 - 0.17070029912733595 * XN ^ 8 + 0.2501531511367821 * XN ^ 9 + 0.3279611048084538 * XN ^ 10
+        ALFA7 = 0.03973552796306703 * XN ^ 7 - 0.03993272440972094 * XN ^ 8 - 0.23917275861375797 * XN ^ 9 + 0.34215442318796035 * XN ^ 10
 
         ' South of the equator the northing is measured down from the 10,000,000 m false northing.
         ' For example, 7468000 S gives 2532000 m, and 2532000 / (0.9996 · 6367449) ≈ 0.3978 rad.
         ' The sign is put back from XHEMIS at the end.
         If XHEMIS = 1 Then
-            XKSIITM = XLNTM / (K0 * KAPA3)
+            XKSIITM = XLNTM / (K0 * RAIORETIFICANTE)
         Else
-            XKSIITM = (10000000.0 - XLNTM) / (K0 * KAPA3)
+            XKSIITM = (10000000.0 - XLNTM) / (K0 * RAIORETIFICANTE)
         End If
         ' Easting is taken relative to the 500000 m false easting. For example, 762300 gives
         ' 262300 / 6364902 ≈ 0.0412.
-        XETATM = (XLETM - E0) / (K0 * KAPA3)
+        XETATM = (XLETM - E0) / (K0 * RAIORETIFICANTE)
         ' CALCULO DA LATITUDE
         XKSII = XKSIITM - (ALFA1 * Math.Sin(2 * XKSIITM) * Math.Cosh(2 * XETATM) + ALFA2 * Math.Sin(4 * XKSIITM) * Math.Cosh(4 * XETATM) + ALFA3 * Math.Sin(6 * XKSIITM) * Math.Cosh(6 * XETATM) + ALFA4 * Math.Sin(8 * XKSIITM) * Math.Cosh(8 * XETATM) + ALFA5 * Math.Sin(10 * XKSIITM) * Math.Cosh(10 * XETATM) + ALFA6 * Math.Sin(12 * XKSIITM) * Math.Cosh(12 * XETATM) + ALFA7 * Math.Sin(14 * XKSIITM) * Math.Cosh(14 * XETATM))
         XETA = XETATM - (ALFA1 * Math.Cos(2 * XKSIITM) * Math.Sinh(2 * XETATM) + ALFA2 * Math.Cos(4 * XKSIITM) * Math.Sinh(4 * XETATM) + ALFA3 * Math.Cos(6 * XKSIITM) * Math.Sinh(6 * XETATM) + ALFA4 * Math.Cos(8 * XKSIITM) * Math.Sinh(8 * XETATM) + ALFA5 * Math.Cos(10 * XKSIITM) * Math.Sinh(10 * XETATM) + ALFA6 * Math.Cos(12 * XKSIITM) * Math.Sinh(12 * XETATM) + ALFA7 * Math.Cos(14 * XKSIITM) * Math.Sinh(14 * XETATM))
 
-        ' IERAD is the tangent of the conformal latitude, taken from the corrected ξ and η. XFI1
+        ' XTAO is the tangent of the conformal latitude, taken from the corrected ξ and η. XDLONRAD
         ' is the longitude offset from the central meridian, in radians.
-        IERAD = Math.Sin(XKSII) / Math.Sqrt((Math.Sinh(XETA) ^ 2 + Math.Cos(XKSII) ^ 2))
-        XFI1 = Math.Atan(Math.Sinh(XETA) / Math.Cos(XKSII))
-        IERAD1 = IERAD
+        XTAO = Math.Sin(XKSII) / Math.Sqrt((Math.Sinh(XETA) ^ 2 + Math.Cos(XKSII) ^ 2))
+        XDLONRAD = Math.Atan(Math.Sinh(XETA) / Math.Cos(XKSII))
+        XTAO1 = XTAO
         ' Seven fixed Newton steps turn the conformal tangent into tan(latitude). There is no
-        ' convergence test, and only IERAD8 (XLATDEG7) reaches the result. XLATDEG1 to XLATDEG6
+        ' convergence test, and only XTAO8 (XLATDEG7) reaches the result. XLATDEG1 to XLATDEG6
         ' only record the steps.
-        XEETA = Math.Sinh(RAIZEQRV * ATanH(RAIZEQRV * IERAD1 / Math.Sqrt(1 + IERAD1 ^ 2)))
-        XFIN = IERAD1 * Math.Sqrt(1 + (XEETA ^ 2)) - XEETA * Math.Sqrt(1 + IERAD1 ^ 2) - IERAD
-        XFIN1 = ((Math.Sqrt((1 + XEETA ^ 2) * (1 + IERAD1 ^ 2)) - XEETA * IERAD1) * (1 - RAIZEQRV ^ 2) * Math.Sqrt(1 + IERAD1 ^ 2)) / (1 + (1 - RAIZEQRV ^ 2) * IERAD1 ^ 2)
-        IERAD2 = IERAD1 - (XFIN / XFIN1) '// PRIMEIRA ITERACAO
-        XEETA1 = Math.Sinh(NRAIZ * ATanH(NRAIZ * IERAD2 / Math.Sqrt(1 + IERAD2 ^ 2)))
-        XFIN2 = IERAD2 * Math.Sqrt(1 + XEETA1 ^ 2) - XEETA1 * Math.Sqrt(1 + IERAD2 ^ 2) - IERAD
-        XFIN3 = ((Math.Sqrt((1 + XEETA1 ^ 2) * (1 + IERAD2 ^ 2)) - XEETA1 * IERAD2) * (1 - NRAIZ ^ 2) * Math.Sqrt(1 + IERAD2 ^ 2)) / (1 + (1 - NRAIZ ^ 2) * IERAD2 ^ 2)
-        IERAD3 = IERAD2 - (XFIN2 / XFIN3) '// SEGUNDA ITERACAO
-        XEETA1 = Math.Sinh(NRAIZ * ATanH(NRAIZ * IERAD3 / Math.Sqrt(1 + IERAD3 ^ 2)))
-        XFIN4 = IERAD3 * Math.Sqrt(1 + XEETA1 ^ 2) - XEETA1 * Math.Sqrt(1 + IERAD3 ^ 2) - IERAD
-        XFIN5 = ((Math.Sqrt((1 + XEETA1 ^ 2) * (1 + IERAD3 ^ 2)) - XEETA1 * IERAD3) * (1 - NRAIZ ^ 2) * Math.Sqrt(1 + IERAD3 ^ 2)) / (1 + (1 - NRAIZ ^ 2) * IERAD3 ^ 2)
-        IERAD4 = IERAD3 - (XFIN4 / XFIN5)
-        XEETA1 = Math.Sinh(NRAIZ * ATanH(NRAIZ * IERAD4 / Math.Sqrt(1 + IERAD4 ^ 2)))
-        XFIN6 = IERAD4 * Math.Sqrt(1 + XEETA1 ^ 2) - XEETA1 * Math.Sqrt(1 + IERAD4 ^ 2) - IERAD
-        XFIN7 = ((Math.Sqrt((1 + XEETA1 ^ 2) * (1 + IERAD4 ^ 2)) - XEETA1 * IERAD4) * (1 - NRAIZ ^ 2) * Math.Sqrt(1 + IERAD4 ^ 2)) / (1 + (1 - NRAIZ ^ 2) * IERAD4 ^ 2)
-        IERAD5 = IERAD4 - (XFIN6 / XFIN7)
-        XEETA1 = Math.Sinh(NRAIZ * ATanH(NRAIZ * IERAD5 / Math.Sqrt(1 + IERAD5 ^ 2)))
-        XFIN8 = IERAD5 * Math.Sqrt(1 + XEETA1 ^ 2) - XEETA1 * Math.Sqrt(1 + IERAD5 ^ 2) - IERAD
-        XFIN9 = ((Math.Sqrt((1 + XEETA1 ^ 2) * (1 + IERAD5 ^ 2)) - XEETA1 * IERAD5) * (1 - NRAIZ ^ 2) * Math.Sqrt(1 + IERAD5 ^ 2)) / (1 + (1 - NRAIZ ^ 2) * IERAD5 ^ 2)
-        IERAD6 = IERAD5 - (XFIN8 / XFIN9)
-        XEETA1 = Math.Sinh(NRAIZ * ATanH(NRAIZ * IERAD6 / Math.Sqrt(1 + IERAD6 ^ 2)))
-        XFIN10 = IERAD6 * Math.Sqrt(1 + XEETA1 ^ 2) - XEETA1 * Math.Sqrt(1 + IERAD6 ^ 2) - IERAD
-        XFIN11 = ((Math.Sqrt((1 + XEETA1 ^ 2) * (1 + IERAD6 ^ 2)) - XEETA1 * IERAD6) * (1 - NRAIZ ^ 2) * Math.Sqrt(1 + IERAD6 ^ 2)) / (1 + (1 - NRAIZ ^ 2) * IERAD6 ^ 2)
-        IERAD7 = IERAD6 - (XFIN10 / XFIN11)
-        XEETA1 = Math.Sinh(NRAIZ * ATanH(NRAIZ * IERAD7 / Math.Sqrt(1 + IERAD7 ^ 2)))
-        XFIN12 = IERAD7 * Math.Sqrt(1 + XEETA1 ^ 2) - XEETA1 * Math.Sqrt(1 + IERAD7 ^ 2) - IERAD
-        XFIN13 = ((Math.Sqrt((1 + XEETA1 ^ 2) * (1 + IERAD7 ^ 2)) - XEETA1 * IERAD7) * (1 - NRAIZ ^ 2) * Math.Sqrt(1 + IERAD7 ^ 2)) / (1 + (1 - NRAIZ ^ 2) * IERAD7 ^ 2)
-        IERAD8 = IERAD7 - (XFIN12 / XFIN13)
+        XEETA = Math.Sinh(EXCENTRICIDADE * ATanH(EXCENTRICIDADE * XTAO1 / Math.Sqrt(1 + XTAO1 ^ 2)))
+        XFIN = XTAO1 * Math.Sqrt(1 + (XEETA ^ 2)) - XEETA * Math.Sqrt(1 + XTAO1 ^ 2) - XTAO
+        XFIN1 = ((Math.Sqrt((1 + XEETA ^ 2) * (1 + XTAO1 ^ 2)) - XEETA * XTAO1) * (1 - EXCENTRICIDADE ^ 2) * Math.Sqrt(1 + XTAO1 ^ 2)) / (1 + (1 - EXCENTRICIDADE ^ 2) * XTAO1 ^ 2)
+        XTAO2 = XTAO1 - (XFIN / XFIN1) '// PRIMEIRA ITERACAO
+        XEETA1 = Math.Sinh(EXCENTRICIDADE * ATanH(EXCENTRICIDADE * XTAO2 / Math.Sqrt(1 + XTAO2 ^ 2)))
+        XFIN2 = XTAO2 * Math.Sqrt(1 + XEETA1 ^ 2) - XEETA1 * Math.Sqrt(1 + XTAO2 ^ 2) - XTAO
+        XFIN3 = ((Math.Sqrt((1 + XEETA1 ^ 2) * (1 + XTAO2 ^ 2)) - XEETA1 * XTAO2) * (1 - EXCENTRICIDADE ^ 2) * Math.Sqrt(1 + XTAO2 ^ 2)) / (1 + (1 - EXCENTRICIDADE ^ 2) * XTAO2 ^ 2)
+        XTAO3 = XTAO2 - (XFIN2 / XFIN3) '// SEGUNDA ITERACAO
+        XEETA1 = Math.Sinh(EXCENTRICIDADE * ATanH(EXCENTRICIDADE * XTAO3 / Math.Sqrt(1 + XTAO3 ^ 2)))
+        XFIN4 = XTAO3 * Math.Sqrt(1 + XEETA1 ^ 2) - XEETA1 * Math.Sqrt(1 + XTAO3 ^ 2) - XTAO
+        XFIN5 = ((Math.Sqrt((1 + XEETA1 ^ 2) * (1 + XTAO3 ^ 2)) - XEETA1 * XTAO3) * (1 - EXCENTRICIDADE ^ 2) * Math.Sqrt(1 + XTAO3 ^ 2)) / (1 + (1 - EXCENTRICIDADE ^ 2) * XTAO3 ^ 2)
+        XTAO4 = XTAO3 - (XFIN4 / XFIN5)
+        XEETA1 = Math.Sinh(EXCENTRICIDADE * ATanH(EXCENTRICIDADE * XTAO4 / Math.Sqrt(1 + XTAO4 ^ 2)))
+        XFIN6 = XTAO4 * Math.Sqrt(1 + XEETA1 ^ 2) - XEETA1 * Math.Sqrt(1 + XTAO4 ^ 2) - XTAO
+        XFIN7 = ((Math.Sqrt((1 + XEETA1 ^ 2) * (1 + XTAO4 ^ 2)) - XEETA1 * XTAO4) * (1 - EXCENTRICIDADE ^ 2) * Math.Sqrt(1 + XTAO4 ^ 2)) / (1 + (1 - EXCENTRICIDADE ^ 2) * XTAO4 ^ 2)
+        XTAO5 = XTAO4 - (XFIN6 / XFIN7)
+        XEETA1 = Math.Sinh(EXCENTRICIDADE * ATanH(EXCENTRICIDADE * XTAO5 / Math.Sqrt(1 + XTAO5 ^ 2)))
+        XFIN8 = XTAO5 * Math.Sqrt(1 + XEETA1 ^ 2) - XEETA1 * Math.Sqrt(1 + XTAO5 ^ 2) - XTAO
+        XFIN9 = ((Math.Sqrt((1 + XEETA1 ^ 2) * (1 + XTAO5 ^ 2)) - XEETA1 * XTAO5) * (1 - EXCENTRICIDADE ^ 2) * Math.Sqrt(1 + XTAO5 ^ 2)) / (1 + (1 - EXCENTRICIDADE ^ 2) * XTAO5 ^ 2)
+        XTAO6 = XTAO5 - (XFIN8 / XFIN9)
+        XEETA1 = Math.Sinh(EXCENTRICIDADE * ATanH(EXCENTRICIDADE * XTAO6 / Math.Sqrt(1 + XTAO6 ^ 2)))
+        XFIN10 = XTAO6 * Math.Sqrt(1 + XEETA1 ^ 2) - XEETA1 * Math.Sqrt(1 + XTAO6 ^ 2) - XTAO
+        XFIN11 = ((Math.Sqrt((1 + XEETA1 ^ 2) * (1 + XTAO6 ^ 2)) - XEETA1 * XTAO6) * (1 - EXCENTRICIDADE ^ 2) * Math.Sqrt(1 + XTAO6 ^ 2)) / (1 + (1 - EXCENTRICIDADE ^ 2) * XTAO6 ^ 2)
+        XTAO7 = XTAO6 - (XFIN10 / XFIN11)
+        XEETA1 = Math.Sinh(EXCENTRICIDADE * ATanH(EXCENTRICIDADE * XTAO7 / Math.Sqrt(1 + XTAO7 ^ 2)))
+        XFIN12 = XTAO7 * Math.Sqrt(1 + XEETA1 ^ 2) - XEETA1 * Math.Sqrt(1 + XTAO7 ^ 2) - XTAO
+        XFIN13 = ((Math.Sqrt((1 + XEETA1 ^ 2) * (1 + XTAO7 ^ 2)) - XEETA1 * XTAO7) * (1 - EXCENTRICIDADE ^ 2) * Math.Sqrt(1 + XTAO7 ^ 2)) / (1 + (1 - EXCENTRICIDADE ^ 2) * XTAO7 ^ 2)
+        XTAO8 = XTAO7 - (XFIN12 / XFIN13)
 
-        XDLONDEG = XFI1 * 180 / PI
-        XLATDEG1 = Math.Atan(IERAD2) * 180 / PI
-        XLATDEG2 = Math.Atan(IERAD3) * 180 / PI
-        XLATDEG3 = Math.Atan(IERAD4) * 180 / PI
-        XLATDEG4 = Math.Atan(IERAD5) * 180 / PI
-        XLATDEG5 = Math.Atan(IERAD6) * 180 / PI
-        XLATDEG6 = Math.Atan(IERAD7) * 180 / PI
-        XLATDEG7 = Math.Atan(IERAD8) * 180 / PI
+        XDLONDEG = XDLONRAD * 180 / PI
+        XLATDEG1 = Math.Atan(XTAO2) * 180 / PI
+        XLATDEG2 = Math.Atan(XTAO3) * 180 / PI
+        XLATDEG3 = Math.Atan(XTAO4) * 180 / PI
+        XLATDEG4 = Math.Atan(XTAO5) * 180 / PI
+        XLATDEG5 = Math.Atan(XTAO6) * 180 / PI
+        XLATDEG6 = Math.Atan(XTAO7) * 180 / PI
+        XLATDEG7 = Math.Atan(XTAO8) * 180 / PI
 
         ' The latitude is computed from a distance to the equator that is always positive. Its
         ' sign comes from the hemisphere alone: only "N" keeps it positive, and every other value
@@ -563,11 +552,9 @@ Public Class FormCONVUTMGEO
             XLATDEC = XLATABS * -1
         End If
 
-        XLARGDEG = XDLONDEG
         ' Longitude is the signed central meridian plus the offset. For example, −45 + 2.56 ≈
         ' −42.44 for the sample point.
-        XLONGDEG = SINALTM + XLARGDEG
-        BARBDEG = Math.Abs(XLARGDEG)
+        XLONGDEG = SINALTM + XDLONDEG
         '' //GRAUS MINUTOS E SEGUNDOS
         IGRAULAT = CInt(Fix(Math.Abs(XLATDEC))) * Math.Sign(XLATDEC)
         IMINLAT = CInt(Fix(Math.Abs(60 * (XLATDEC - IGRAULAT))))
