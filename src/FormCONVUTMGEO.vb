@@ -623,10 +623,8 @@ Public Class FormCONVUTMGEO
         Dim XLONGMS As Double
         Dim XLARGDEC As Double
         Dim XLONGDEC As Double
-        Dim FUSO As Integer
         Dim MC As Integer
-        Dim FUSOX As Integer
-        Dim MCX As Integer
+        Dim FUSO As Integer
         Dim FE As Double
         Dim XSINLAT As Double
         Dim XVALLAT As Double
@@ -641,7 +639,7 @@ Public Class FormCONVUTMGEO
         Dim XMLON As Double
         Dim XSLON As Double
         Dim CM As Double
-        Dim SalMS As String
+        Dim SINALCM As String
         Dim XANGDEG As Double
         Dim XGRAU As String
         Dim XMIN As String
@@ -696,30 +694,28 @@ Public Class FormCONVUTMGEO
         XLARGDEC = (XGLAT + XMLAT / 60 + XSLAT / 3600) * XSINLAT
         XLONGDEC = (XGLON + XMLON / 60 + XSLON / 3600) * XSINLON
 
-        FUSO = CInt(Int(XLONGDEC / 6) * 6 + 3)
-        MC = CInt(Fix(FUSO / 6) + 31)
-        FUSOX = FUSO
-        MCX = CInt(Fix(FUSOX / 6) + 31)
+        MC = CInt(Int(XLONGDEC / 6) * 6 + 3)
+        FUSO = CInt(Fix(MC / 6) + 31)
         ' The scale factor is 0.9996 / sqrt(1 − (cos φ · sin Δλ)²), where Δλ is measured from
-        ' FUSOX. It equals 0.9996 when Δλ is 0.
-        FE = 0.9996 / Math.Sqrt(1 - (Math.Cos(RADIANOS(XLARGDEC)) * Math.Sin(RADIANOS(XLONGDEC - FUSOX))) ^ 2)
+        ' MC. It equals 0.9996 when Δλ is 0.
+        FE = 0.9996 / Math.Sqrt(1 - (Math.Cos(RADIANOS(XLARGDEC)) * Math.Sin(RADIANOS(XLONGDEC - MC))) ^ 2)
 
         'CALCULO DA CONVERGENCIA MERIDIANA "CM"
-        CM = (XLONGDEC - FUSOX) * Math.Sin(RADIANOS(XLARGDEC))
+        CM = (XLONGDEC - MC) * Math.Sin(RADIANOS(XLARGDEC))
 
         ' An explicit sign is needed because the degree, minute and second parts below are taken
         ' as absolute values.
         If CM < 0 Then
-            SalMS = "-"
+            SINALCM = "-"
         Else
-            SalMS = "+"
+            SINALCM = "+"
         End If
         XANGDEG = CM
 
         XGRAU = Math.Abs(Fix(XANGDEG))
         XMIN = Math.Abs(Fix((XANGDEG - Fix(XANGDEG)) * 60))
         XSEG = Format(Math.Abs(((XANGDEG - Fix(XANGDEG)) * 60 - Fix((XANGDEG - Fix(XANGDEG)) * 60)) * 60), "00.000")
-        VVCM = SalMS & XGRAU & "°" & XMIN & "'" & XSEG & Chr(34) & " "
+        VVCM = SINALCM & XGRAU & "°" & XMIN & "'" & XSEG & Chr(34) & " "
 
         RTCONV.Text = RTCONV.Text & "Convergência Meridiana = " & VVCM & vbCrLf
 
