@@ -583,8 +583,6 @@ Public Class FormCONVGEOUTM
 
         Dim FUSO As Integer
         Dim MERC As Integer
-        Dim MERS As Integer
-        Dim MERS2 As Integer
         Dim SEGB As Double
 
         SEGL = Val(TXTLOS.Text)
@@ -632,14 +630,12 @@ Public Class FormCONVGEOUTM
         End If
         ' Central meridian of the zone. Zone 23 gives 6 * 23 - 183 = -45, and zone 32 gives 9.
         MERC = 6 * FUSO - 183
-        MERS = MERC
-        MERS2 = MERS
 
         ' The series takes the absolute offset. SINALE keeps whether the point lies east of the
         ' meridian, for the easting.
-        Dim VVDLON As Double = Math.Abs(VVLONGS - MERS2)
+        Dim VVDLON As Double = Math.Abs(VVLONGS - MERC)
         Dim VVDLONR As Double = VVDLON * PI / 180
-        If VVLONGS > MERS2 Then SINALE = 1 Else SINALE = -1
+        If VVLONGS > MERC Then SINALE = 1 Else SINALE = -1
         ' //////////////////////////////////////////////////////////////////////////////////
 
         If IDATUM = 0 Then             'SEGMENTAL BLOCO 1_2/2 SAD-69
@@ -900,61 +896,59 @@ Public Class FormCONVGEOUTM
         Dim LONINT As Double
 
         Dim MERC As Integer
-        Dim MERV As Integer
-        Dim MERS As Integer
-        Dim MERS2 As Integer
+        Dim FUSO As Integer
 
         Dim FE As Double
-        Dim S1 As Double
-        Dim S2 As Double
-        Dim S3 As Double
-        Dim S4 As Double
-        Dim S5 As Double
-        Dim S6 As Double
-        Dim T1 As Double
-        Dim T2 As Double
-        Dim T3 As Double
-        Dim T4 As Double
-        Dim T5 As Double
-        Dim T6 As Double
+        Dim XSINLAT As Double
+        Dim XVALLAT As Double
+        Dim XGLAT As Double
+        Dim XRESLAT As Double
+        Dim XMLAT As Double
+        Dim XSLAT As Double
+        Dim XSINLON As Double
+        Dim XVALLON As Double
+        Dim XGLON As Double
+        Dim XRESLON As Double
+        Dim XMLON As Double
+        Dim XSLON As Double
         Dim CM As Double
 
         'Convergencia meridiana
-        Dim CA As String
+        Dim SINALCM As String
 
-        Dim ZZLAT As Double
-        Dim AA As String
-        Dim AB As String
-        Dim AC As String
+        Dim XANGDEG As Double
+        Dim XGRAU As String
+        Dim XMIN As String
+        Dim XSEG As String
 
         ' //////////////////////////////////////////////////////////////////////////////////////
         ' latitude => componentes de grau/minuto/segundo
-        ZZLAT = XXLATDEC              'lbllatguid = coordenada decimal
-        ' AA, AB and AC are the unsigned degree, minute and second parts. AC keeps five decimals
-        ' so the packed form below keeps 1e-5 seconds.
-        AA = Math.Abs(Fix(ZZLAT))     'lbllatdec insere a coordenada decimal
-        AB = Math.Abs(Fix((ZZLAT - Fix(ZZLAT)) * 60))
-        AC = Format(Math.Abs((((ZZLAT - Fix(ZZLAT)) * 60) - Fix(((ZZLAT - Fix(ZZLAT)) * 60))) * 60), "00.00000")
+        XANGDEG = XXLATDEC              'lbllatguid = coordenada decimal
+        ' XGRAU, XMIN and XSEG are the unsigned degree, minute and second parts. XSEG keeps five
+        ' decimals so the packed form below keeps 1e-5 seconds.
+        XGRAU = Math.Abs(Fix(XANGDEG))     'lbllatdec insere a coordenada decimal
+        XMIN = Math.Abs(Fix((XANGDEG - Fix(XANGDEG)) * 60))
+        XSEG = Format(Math.Abs((((XANGDEG - Fix(XANGDEG)) * 60) - Fix(((XANGDEG - Fix(XANGDEG)) * 60))) * 60), "00.00000")
         ' //////////////////////////////////////////////////////////////////////////////////////
         ' componente de grau/minuto/segundo => latitude
         ' latitude => preenche com 2 '0' a esquerda do ponto decimal
-        GR_GRAUG = AA
-        GR_MING = AB.PadLeft(2, "0"c)
-        GR_SEGG = Fix(Val(AC)).ToString.PadLeft(2, "0"c)
-        GR_SEGD = Val(AC).ToString
+        GR_GRAUG = XGRAU
+        GR_MING = XMIN.PadLeft(2, "0"c)
+        GR_SEGG = Fix(Val(XSEG)).ToString.PadLeft(2, "0"c)
+        GR_SEGD = Val(XSEG).ToString
         GR_SEGD = Fix((Val(GR_SEGD) - (Fix(Val(GR_SEGG)))) * 100000).ToString.PadLeft(5, "0"c)
         ' longitude => componentes de grau/minuto/segundo
-        ZZLAT = XXLONDEC              'lblon = coordenada decimal
+        XANGDEG = XXLONDEC              'lblon = coordenada decimal
         ' longitude => preenche com 2 '0'
-        AA = Math.Abs(Fix(ZZLAT))
-        AB = Math.Abs(Fix((ZZLAT - Fix(ZZLAT)) * 60))
-        AC = Format(Math.Abs((((ZZLAT - Fix(ZZLAT)) * 60) - Fix(((ZZLAT - Fix(ZZLAT)) * 60))) * 60), "00.00000")
+        XGRAU = Math.Abs(Fix(XANGDEG))
+        XMIN = Math.Abs(Fix((XANGDEG - Fix(XANGDEG)) * 60))
+        XSEG = Format(Math.Abs((((XANGDEG - Fix(XANGDEG)) * 60) - Fix(((XANGDEG - Fix(XANGDEG)) * 60))) * 60), "00.00000")
         ' //////////////////////////////////////////////////////////////////////////////////////
         'preenche com 2 '0'
-        GR_GRAUM = AA
-        GR_MINM = AB.PadLeft(2, "0"c)
-        GR_SEGMG = Fix(Val(AC)).ToString.PadLeft(2, "0"c)
-        GR_SEGMD = Val(AC).ToString
+        GR_GRAUM = XGRAU
+        GR_MINM = XMIN.PadLeft(2, "0"c)
+        GR_SEGMG = Fix(Val(XSEG)).ToString.PadLeft(2, "0"c)
+        GR_SEGMD = Val(XSEG).ToString
         GR_SEGMD = Fix((Val(GR_SEGMD) - (Fix(Val(GR_SEGMG)))) * 100000).ToString.PadLeft(5, "0"c)
 
         ' //////////////////////////////////////////////////////////////////////////////////////
@@ -976,57 +970,56 @@ Public Class FormCONVGEOUTM
         End If
         ' //////////////////////////////////////////////////////////////////////////////////////
         'DDMMSS=DDD+((MMM+(SSS/60))/60)
-        S1 = Math.Sign(XLATDEC)
-        ' Unpacks the value. For 23.30155: S3 = 23, S5 = 30 and S6 ≈ 15.5, so LATINT ≈ 23.50431.
-        S2 = XLATDEC * S1
-        S3 = Int(S2)
-        S4 = (S2 - S3) * 100
-        S5 = Int(S4)
-        S6 = (S4 - S5) * 100
+        XSINLAT = Math.Sign(XLATDEC)
+        ' Unpacks the value. For 23.30155: XGLAT = 23, XMLAT = 30 and XSLAT ≈ 15.5, so LATINT ≈
+        ' 23.50431.
+        XVALLAT = XLATDEC * XSINLAT
+        XGLAT = Int(XVALLAT)
+        XRESLAT = (XVALLAT - XGLAT) * 100
+        XMLAT = Int(XRESLAT)
+        XSLAT = (XRESLAT - XMLAT) * 100
 
-        T1 = Math.Sign(XLODEC)
-        T2 = XLODEC * T1
-        T3 = Int(T2)
-        T4 = (T2 - T3) * 100
-        T5 = Int(T4)
-        T6 = (T4 - T5) * 100
+        XSINLON = Math.Sign(XLODEC)
+        XVALLON = XLODEC * XSINLON
+        XGLON = Int(XVALLON)
+        XRESLON = (XVALLON - XGLON) * 100
+        XMLON = Int(XRESLON)
+        XSLON = (XRESLON - XMLON) * 100
         'LATITUDE
-        LATINT = (S3 + (S5 / 60) + (S6 / 3600)) * S1
+        LATINT = (XGLAT + (XMLAT / 60) + (XSLAT / 3600)) * XSINLAT
         'LONGITUDE
-        LONINT = (T3 + (T5 / 60) + (T6 / 3600)) * T1
+        LONINT = (XGLON + (XMLON / 60) + (XSLON / 3600)) * XSINLON
         'BIFURCACAO PARA DETERMINAR FUSO E MC
         MERC = CInt(Int(LONINT / 6) * 6 + 3)
-        MERV = CInt(Fix(MERC / 6) + 31)
+        FUSO = CInt(Fix(MERC / 6) + 31)
 
-        MERS = MERC
-        MERS2 = CInt(Fix(MERS / 6) + 31)
 
         Dim K0 As Double = 0.9996
         Dim K1 As Double = 1
         Dim COSLAT As Double = Math.Cos(RADIANOS(LATINT))
         ' Scale factor k0 / sqrt(1 - (cos phi * sin dlambda)^2). At phi = -23.5 and dlambda =
         ' -1.5, this gives 0.9996 / 0.999712 ≈ 0.999888.
-        FE = K0 / Math.Sqrt(K1 - (COSLAT * Math.Sin(RADIANOS(LONINT - MERS))) ^ 2)
+        FE = K0 / Math.Sqrt(K1 - (COSLAT * Math.Sin(RADIANOS(LONINT - MERC))) ^ 2)
         ' //////////////////////////////////////////////////////////////////////////////////////
 
-        CM = (LONINT - MERS) * Math.Sin(RADIANOS(LATINT))
+        CM = (LONINT - MERC) * Math.Sin(RADIANOS(LATINT))
 
         ' //////////////////////////////////////////////////////////////////////////////////////
         'convergencia meridiana - cm
         If CM < 0 Then
             ' CM above is dlambda * sin(phi) in degrees. At -23.5 latitude, 1.5 west of the
-            ' meridian, it is about +0.598. The sign is kept in CA, since the parts below are
+            ' meridian, it is about +0.598. The sign is kept in SINALCM, since the parts below are
             ' absolute.
-            CA = "-"
+            SINALCM = "-"
         Else
-            CA = "+"
+            SINALCM = "+"
         End If
 
-        ZZLAT = CM
-        AA = Math.Abs(Fix(ZZLAT))            'grau = CHR$(176)
-        AB = Math.Abs(Fix((ZZLAT - Fix(ZZLAT)) * 60))
-        AC = Format(Math.Abs((((ZZLAT - Fix(ZZLAT)) * 60) - Fix(((ZZLAT - Fix(ZZLAT)) * 60))) * 60), "00.000")
-        VVCM = CA & AA & "°" & AB & "'" & AC & """" & " "
+        XANGDEG = CM
+        XGRAU = Math.Abs(Fix(XANGDEG))            'grau = CHR$(176)
+        XMIN = Math.Abs(Fix((XANGDEG - Fix(XANGDEG)) * 60))
+        XSEG = Format(Math.Abs((((XANGDEG - Fix(XANGDEG)) * 60) - Fix(((XANGDEG - Fix(XANGDEG)) * 60))) * 60), "00.000")
+        VVCM = SINALCM & XGRAU & "°" & XMIN & "'" & XSEG & """" & " "
         RTCONV.Text = RTCONV.Text & "--------------------" & vbCrLf
         RTCONV.Text = RTCONV.Text & "Convergência Meridiana = " & VVCM & vbCrLf
         ' //////////////////////////////////////////////////////////////////////////////////////
