@@ -136,11 +136,11 @@ Public Class FormCONVGEOUTM
         If ICONV = 1 Then
             Me.Hide()
 
-            Dim FormCONVGEOUTM As FormCONVUTMGEO
-            FormCONVGEOUTM = New FormCONVUTMGEO
+            Dim FORMCONVUTM_GE As FormCONVUTMGEO
+            FORMCONVUTM_GE = New FormCONVUTMGEO
 
-            Bricscad.ApplicationServices.Application.ShowModalDialog(FormCONVGEOUTM)
-            FormCONVGEOUTM.Dispose()
+            Bricscad.ApplicationServices.Application.ShowModalDialog(FORMCONVUTM_GE)
+            FORMCONVUTM_GE.Dispose()
         End If
 
     End Sub
@@ -218,21 +218,13 @@ Public Class FormCONVGEOUTM
         End Select
 
         Dim VVE As Double
-        Dim VVE2 As Double
-        Dim VVF As Double
         Dim VVK0 As Double
-        Dim VVK As Double
 
-        ' First eccentricity e = sqrt(1 - (b/a)^2). For WGS-84 this is about 0.0818192. VVE2 holds
-        ' the same value for the later Newton steps.
+        ' First eccentricity e = sqrt(1 - (b/a)^2). For WGS-84 this is about 0.0818192.
         VVE = Math.Sqrt(1 - (VVB / VVA) ^ 2)
-        VVE2 = VVE
-        VVF = 0
         VVK0 = 0.9996
-        VVK = VVK0
 
-        Dim VVE3 As Double
-        Dim VVE4 As Double
+        Dim VVFALSOESTE As Double
         Dim VVN As Double
         Dim VVR As Double
         Dim VVN3 As Double
@@ -243,9 +235,8 @@ Public Class FormCONVGEOUTM
         Dim VVN8 As Double
         Dim VVN9 As Double
 
-        VVE3 = (1 - Math.Sqrt(1 - VVE * VVE)) / (1 + Math.Sqrt(1 - VVE * VVE))
         ' UTM false easting in metres.
-        VVE4 = 500000
+        VVFALSOESTE = 500000
         ' Third flattening n. For WGS-84 and SIRGAS2000, n ≈ 0.00167922.
         VVN = (VVA - VVB) / (VVA + VVB)
         ' Rectifying radius A. For WGS-84, A ≈ 6367449.146 m, so k0 * A ≈ 6364902.17 m.
@@ -285,17 +276,17 @@ Public Class FormCONVGEOUTM
 
         If VVNSSINAL = 1 Then
             ' Converts northing to the rectifying-sphere coordinate xi.
-            VVXI = VVUTMN / (VVK * VVR)
+            VVXI = VVUTMN / (VVK0 * VVR)
         Else
             ' In the south the northing is measured back from the 10,000,000 m false northing, so
             ' xi stays positive. The latitude sign is put back from VVNSSINAL later. With the
             ' sample 7468000 S, xi ≈ 2532000 / 6364902 ≈ 0.3978.
-            VVXI = (10000000 - VVUTMN) / (VVK * VVR)
+            VVXI = (10000000 - VVUTMN) / (VVK0 * VVR)
         End If
 
         ' eta is negative west of the central meridian. With the sample 762300, eta ≈ 262300 /
         ' 6364902 ≈ 0.0412.
-        VVXI1 = (VVUTME - VVE4) / (VVK * VVR)
+        VVXI1 = (VVUTME - VVFALSOESTE) / (VVK0 * VVR)
 
         Dim VVXIM As Double
         Dim VVETA As Double
@@ -320,7 +311,7 @@ Public Class FormCONVGEOUTM
         ' Latitude/Longitud Dec Fixed= 0 => Isometrica => Geografica
         ' Latitude
         Dim VVTAO As Double
-        Dim VVPHI0 As Double
+        Dim VVDLONRAD As Double
         Dim VVTAOI As Double
         Dim VVFUNCTAO As Double
         Dim VVFUNCSIGMA As Double
@@ -354,9 +345,9 @@ Public Class FormCONVGEOUTM
         ' VVTAO is tan of the conformal latitude. It is the target value for the Newton solve
         ' below.
         VVTAO = Math.Sin(VVXIM) / Math.Sqrt(Math.Pow(Math.Sinh(VVETA), 2) + Math.Pow(Math.Cos(VVXIM), 2))
-        ' This is the longitude offset from the central meridian in radians, not a latitude. It is
-        ' converted to degrees into VVRAD2DEG.
-        VVPHI0 = Math.Atan(Math.Sinh(VVETA) / Math.Cos(VVXIM))
+        ' The longitude offset from the central meridian in radians. It is converted to degrees into
+        ' VVDLONDEG.
+        VVDLONRAD = Math.Atan(Math.Sinh(VVETA) / Math.Cos(VVXIM))
         VVTAOI = VVTAO
 
         ' Each block is one Newton step on tan(latitude). f(t) = t * sqrt(1 + s^2) - s * sqrt(1 +
@@ -367,39 +358,39 @@ Public Class FormCONVGEOUTM
         VVDELTATAO = (Math.Sqrt((1 + Math.Pow(VVFUNCTAO, 2)) * (1 + Math.Pow(VVTAOI, 2))) - VVFUNCTAO * VVTAOI) * (1 - Math.Pow(VVE, 2)) * Math.Sqrt(1 + Math.Pow(VVTAOI, 2)) / (1 + (1 - Math.Pow(VVE, 2)) * Math.Pow(VVTAOI, 2))
         VVPHI1 = VVTAOI - VVFUNCSIGMA / VVDELTATAO
 
-        VVFUNCTAON = Math.Sinh(VVE2 * ATanH(VVE2 * VVPHI1 / Math.Sqrt(1 + Math.Pow(VVPHI1, 2))))
+        VVFUNCTAON = Math.Sinh(VVE * ATanH(VVE * VVPHI1 / Math.Sqrt(1 + Math.Pow(VVPHI1, 2))))
         VVFUNCSIGMAN = VVPHI1 * Math.Sqrt(1 + Math.Pow(VVFUNCTAON, 2)) - VVFUNCTAON * Math.Sqrt(1 + Math.Pow(VVPHI1, 2)) - VVTAO
-        VVDELTATAON = (Math.Sqrt((1 + Math.Pow(VVFUNCTAON, 2)) * (1 + Math.Pow(VVPHI1, 2))) - VVFUNCTAON * VVPHI1) * (1 - Math.Pow(VVE2, 2)) * Math.Sqrt(1 + Math.Pow(VVPHI1, 2)) / (1 + (1 - Math.Pow(VVE2, 2)) * Math.Pow(VVPHI1, 2))
+        VVDELTATAON = (Math.Sqrt((1 + Math.Pow(VVFUNCTAON, 2)) * (1 + Math.Pow(VVPHI1, 2))) - VVFUNCTAON * VVPHI1) * (1 - Math.Pow(VVE, 2)) * Math.Sqrt(1 + Math.Pow(VVPHI1, 2)) / (1 + (1 - Math.Pow(VVE, 2)) * Math.Pow(VVPHI1, 2))
         VVPHI2 = VVPHI1 - VVFUNCSIGMAN / VVDELTATAON
 
-        VVFUNCTAON1 = Math.Sinh(VVE2 * ATanH(VVE2 * VVPHI2 / Math.Sqrt(1 + Math.Pow(VVPHI2, 2))))
+        VVFUNCTAON1 = Math.Sinh(VVE * ATanH(VVE * VVPHI2 / Math.Sqrt(1 + Math.Pow(VVPHI2, 2))))
         VVFUNCSIGMAN1 = VVPHI2 * Math.Sqrt(1 + Math.Pow(VVFUNCTAON1, 2)) - VVFUNCTAON1 * Math.Sqrt(1 + Math.Pow(VVPHI2, 2)) - VVTAO
-        VVDELTATAON1 = (Math.Sqrt((1 + Math.Pow(VVFUNCTAON1, 2)) * (1 + Math.Pow(VVPHI2, 2))) - VVFUNCTAON1 * VVPHI2) * (1 - Math.Pow(VVE2, 2)) * Math.Sqrt(1 + Math.Pow(VVPHI2, 2)) / (1 + (1 - Math.Pow(VVE2, 2)) * Math.Pow(VVPHI2, 2))
+        VVDELTATAON1 = (Math.Sqrt((1 + Math.Pow(VVFUNCTAON1, 2)) * (1 + Math.Pow(VVPHI2, 2))) - VVFUNCTAON1 * VVPHI2) * (1 - Math.Pow(VVE, 2)) * Math.Sqrt(1 + Math.Pow(VVPHI2, 2)) / (1 + (1 - Math.Pow(VVE, 2)) * Math.Pow(VVPHI2, 2))
         VVPHI3 = VVPHI2 - VVFUNCSIGMAN1 / VVDELTATAON1
 
-        VVFUNCTAON2 = Math.Sinh(VVE2 * ATanH(VVE2 * VVPHI3 / Math.Sqrt(1 + Math.Pow(VVPHI3, 2))))
+        VVFUNCTAON2 = Math.Sinh(VVE * ATanH(VVE * VVPHI3 / Math.Sqrt(1 + Math.Pow(VVPHI3, 2))))
         VVFUNCSIGMAN2 = VVPHI3 * Math.Sqrt(1 + Math.Pow(VVFUNCTAON2, 2)) - VVFUNCTAON2 * Math.Sqrt(1 + Math.Pow(VVPHI3, 2)) - VVTAO
-        VVDELTATAON2 = (Math.Sqrt((1 + Math.Pow(VVFUNCTAON2, 2)) * (1 + Math.Pow(VVPHI3, 2))) - VVFUNCTAON2 * VVPHI3) * (1 - Math.Pow(VVE2, 2)) * Math.Sqrt(1 + Math.Pow(VVPHI3, 2)) / (1 + (1 - Math.Pow(VVE2, 2)) * Math.Pow(VVPHI3, 2))
+        VVDELTATAON2 = (Math.Sqrt((1 + Math.Pow(VVFUNCTAON2, 2)) * (1 + Math.Pow(VVPHI3, 2))) - VVFUNCTAON2 * VVPHI3) * (1 - Math.Pow(VVE, 2)) * Math.Sqrt(1 + Math.Pow(VVPHI3, 2)) / (1 + (1 - Math.Pow(VVE, 2)) * Math.Pow(VVPHI3, 2))
         VVPHI4 = VVPHI3 - VVFUNCSIGMAN2 / VVDELTATAON2
 
-        VVFUNCTAON3 = Math.Sinh(VVE2 * ATanH(VVE2 * VVPHI4 / Math.Sqrt(1 + Math.Pow(VVPHI4, 2))))
+        VVFUNCTAON3 = Math.Sinh(VVE * ATanH(VVE * VVPHI4 / Math.Sqrt(1 + Math.Pow(VVPHI4, 2))))
         VVFUNCSIGMAN3 = VVPHI4 * Math.Sqrt(1 + Math.Pow(VVFUNCTAON3, 2)) - VVFUNCTAON3 * Math.Sqrt(1 + Math.Pow(VVPHI4, 2)) - VVTAO
-        VVDELTATAON3 = (Math.Sqrt((1 + Math.Pow(VVFUNCTAON3, 2)) * (1 + Math.Pow(VVPHI4, 2))) - VVFUNCTAON3 * VVPHI4) * (1 - Math.Pow(VVE2, 2)) * Math.Sqrt(1 + Math.Pow(VVPHI4, 2)) / (1 + (1 - Math.Pow(VVE2, 2)) * Math.Pow(VVPHI4, 2))
+        VVDELTATAON3 = (Math.Sqrt((1 + Math.Pow(VVFUNCTAON3, 2)) * (1 + Math.Pow(VVPHI4, 2))) - VVFUNCTAON3 * VVPHI4) * (1 - Math.Pow(VVE, 2)) * Math.Sqrt(1 + Math.Pow(VVPHI4, 2)) / (1 + (1 - Math.Pow(VVE, 2)) * Math.Pow(VVPHI4, 2))
         VVPHI5 = VVPHI4 - VVFUNCSIGMAN3 / VVDELTATAON3
 
-        VVFUNCTAON4 = Math.Sinh(VVE2 * ATanH(VVE2 * VVPHI5 / Math.Sqrt(1 + Math.Pow(VVPHI5, 2))))
+        VVFUNCTAON4 = Math.Sinh(VVE * ATanH(VVE * VVPHI5 / Math.Sqrt(1 + Math.Pow(VVPHI5, 2))))
         VVFUNCSIGMAN4 = VVPHI5 * Math.Sqrt(1 + Math.Pow(VVFUNCTAON4, 2)) - VVFUNCTAON4 * Math.Sqrt(1 + Math.Pow(VVPHI5, 2)) - VVTAO
-        VVDELTATAON4 = (Math.Sqrt((1 + Math.Pow(VVFUNCTAON4, 2)) * (1 + Math.Pow(VVPHI5, 2))) - VVFUNCTAON4 * VVPHI5) * (1 - Math.Pow(VVE2, 2)) * Math.Sqrt(1 + Math.Pow(VVPHI5, 2)) / (1 + (1 - Math.Pow(VVE2, 2)) * Math.Pow(VVPHI5, 2))
+        VVDELTATAON4 = (Math.Sqrt((1 + Math.Pow(VVFUNCTAON4, 2)) * (1 + Math.Pow(VVPHI5, 2))) - VVFUNCTAON4 * VVPHI5) * (1 - Math.Pow(VVE, 2)) * Math.Sqrt(1 + Math.Pow(VVPHI5, 2)) / (1 + (1 - Math.Pow(VVE, 2)) * Math.Pow(VVPHI5, 2))
         VVPHI6 = VVPHI5 - VVFUNCSIGMAN4 / VVDELTATAON4
 
-        VVFUNCTAON5 = Math.Sinh(VVE2 * ATanH(VVE2 * VVPHI6 / Math.Sqrt(1 + Math.Pow(VVPHI6, 2))))
+        VVFUNCTAON5 = Math.Sinh(VVE * ATanH(VVE * VVPHI6 / Math.Sqrt(1 + Math.Pow(VVPHI6, 2))))
         VVFUNCSIGMAN5 = VVPHI6 * Math.Sqrt(1 + Math.Pow(VVFUNCTAON5, 2)) - VVFUNCTAON5 * Math.Sqrt(1 + Math.Pow(VVPHI6, 2)) - VVTAO
-        VVDELTATAON5 = (Math.Sqrt((1 + Math.Pow(VVFUNCTAON5, 2)) * (1 + Math.Pow(VVPHI6, 2))) - VVFUNCTAON5 * VVPHI6) * (1 - Math.Pow(VVE2, 2)) * Math.Sqrt(1 + Math.Pow(VVPHI6, 2)) / (1 + (1 - Math.Pow(VVE2, 2)) * Math.Pow(VVPHI6, 2))
+        VVDELTATAON5 = (Math.Sqrt((1 + Math.Pow(VVFUNCTAON5, 2)) * (1 + Math.Pow(VVPHI6, 2))) - VVFUNCTAON5 * VVPHI6) * (1 - Math.Pow(VVE, 2)) * Math.Sqrt(1 + Math.Pow(VVPHI6, 2)) / (1 + (1 - Math.Pow(VVE, 2)) * Math.Pow(VVPHI6, 2))
         ' Seven steps in all. The VVPHI values are tangents, not angles, which is why Atan is
         ' applied when converting to degrees.
         VVPHID = VVPHI6 - VVFUNCSIGMAN5 / VVDELTATAON5
 
-        Dim VVRAD2DEG As Double
+        Dim VVDLONDEG As Double
         Dim VVLATDEG1 As Double
         Dim VVLATDEG2 As Double
         Dim VVLATDEG3 As Double
@@ -408,7 +399,7 @@ Public Class FormCONVGEOUTM
         Dim VVLATDEG6 As Double
         Dim VVLATDEGDEC As Double    ' latitude dec
 
-        VVRAD2DEG = VVPHI0 * 180 / PI
+        VVDLONDEG = VVDLONRAD * 180 / PI
         VVLATDEG1 = Math.Atan(VVPHI1) * 180 / PI
         VVLATDEG2 = Math.Atan(VVPHI2) * 180 / PI
         VVLATDEG3 = Math.Atan(VVPHI3) * 180 / PI
@@ -432,15 +423,13 @@ Public Class FormCONVGEOUTM
             VVLAGORESULT = VVLAGM * -1
         End If
 
-        Dim VVLONRESULT As Double
         Dim VVLOMORESULT As Double
         Dim VVLOMM As Double        ' MODULO
 
-        VVLONRESULT = VVRAD2DEG
         ' Adds the signed central meridian. For example, an offset of -1.5 on meridian 45 W gives
         ' -45 + -1.5 = -46.5.
-        VVLOMORESULT = VVMC + VVLONRESULT
-        VVLOMM = Math.Abs(VVLONRESULT)
+        VVLOMORESULT = VVMC + VVDLONDEG
+        VVLOMM = Math.Abs(VVDLONDEG)
 
         Dim VVLAGMX As Integer
         Dim VVLAMMX As Integer
@@ -452,7 +441,7 @@ Public Class FormCONVGEOUTM
         ' SS / GG.MMSS
         Dim VVLATGMS As String
 
-        VVLATGMS = CStr(VVLAGMX) & "°" & CStr(VVLAMMX) & "'" & CStr(VVLASSX.ToString("F5")) & """"
+        VVLATGMS = CStr(VVLAGMX) & "°" & CStr(VVLAMMX) & "'" & VVLASSX.ToString("F5") & """"
 
         ' //////////////////////////////////////////////////////////////////////
         'LONGITUDE
@@ -466,7 +455,7 @@ Public Class FormCONVGEOUTM
         ' SS / GG.MMSS
         Dim VVLONMGMS As String
 
-        VVLONMGMS = CStr(VVLOGMX) & "°" & CStr(VVLOMMX) & "'" & CStr(VVLOSSX.ToString("F5")) & """"
+        VVLONMGMS = CStr(VVLOGMX) & "°" & CStr(VVLOMMX) & "'" & VVLOSSX.ToString("F5") & """"
 
         FLAGCALCULA = True
 
@@ -487,14 +476,14 @@ Public Class FormCONVGEOUTM
 
         VVLONDEC = VVLONMGG
 
-        VVLONGMS1 = TXTLOG.Text & "°" & TXTLOM.Text & "'" & CStr(TXTLOS.Text) & """" & " " & VVEW
+        VVLONGMS1 = TXTLOG.Text & "°" & TXTLOM.Text & "'" & TXTLOS.Text & """" & " " & VVEW
 
         If VVEW = "W" Then
-            VVLONGMS2 = "-" & TXTLOG.Text & "°" & TXTLOM.Text & "'" & CStr(TXTLOS.Text) & """" & " "
+            VVLONGMS2 = "-" & TXTLOG.Text & "°" & TXTLOM.Text & "'" & TXTLOS.Text & """" & " "
         End If
 
         If VVEW = "E" Then
-            VVLONGMS2 = TXTLOG.Text & "°" & TXTLOM.Text & "'" & CStr(TXTLOS.Text) & """" & " "
+            VVLONGMS2 = TXTLOG.Text & "°" & TXTLOM.Text & "'" & TXTLOS.Text & """" & " "
         End If
 
         RTCONV.Text = "--------------------" & vbCrLf
@@ -519,13 +508,13 @@ Public Class FormCONVGEOUTM
 
         VVLATDEC = VVLAGMGG
 
-        VVLATGMS1 = TXTLAG.Text & "°" & TXTLAM.Text & "'" & CStr(TXTLAS.Text) & """" & " " & VVNS
+        VVLATGMS1 = TXTLAG.Text & "°" & TXTLAM.Text & "'" & TXTLAS.Text & """" & " " & VVNS
 
         If VVNS = "S" Then
-            VVLATGMS2 = "-" & TXTLAG.Text & "°" & TXTLAM.Text & "'" & CStr(TXTLAS.Text) & """" & " "
+            VVLATGMS2 = "-" & TXTLAG.Text & "°" & TXTLAM.Text & "'" & TXTLAS.Text & """" & " "
         End If
         If VVNS = "N" Then
-            VVLATGMS2 = TXTLAG.Text & "°" & TXTLAM.Text & "'" & CStr(TXTLAS.Text) & """" & " "
+            VVLATGMS2 = TXTLAG.Text & "°" & TXTLAM.Text & "'" & TXTLAS.Text & """" & " "
         End If
 
         RTCONV.Text = RTCONV.Text & "--------------------" & vbCrLf
@@ -638,7 +627,7 @@ Public Class FormCONVGEOUTM
         If VVLONGS > MERC Then SINALE = 1 Else SINALE = -1
         ' //////////////////////////////////////////////////////////////////////////////////
 
-        If IDATUM = 0 Then             'SEGMENTAL BLOCO 1_2/2 SAD-69
+        If IDATUM = 0 Then             'SAD-69
             ' These semi-axes must match the table in CALCULA_UTMGEO, or the two directions will
             ' not round-trip.
             A = 6378160                'CALCULOS DE COORDENADAS: FONTE ''
@@ -646,19 +635,19 @@ Public Class FormCONVGEOUTM
 
         End If
 
-        If IDATUM = 1 Then             'SEGMENTAL BLOCO 1_2/2 CORREGO ALEGRE
+        If IDATUM = 1 Then             'CORREGO ALEGRE
             A = 6378388                'CALCULOS DE COORDENADAS: FONTE ''
             B = 6356911.94612795       'WWW.IGAC.GOV.CO/IGAC_WEB/DOWNLOAD/PAG/PUB_TECNICOS/ARTICULO(C).PDF''
 
         End If
 
-        If IDATUM = 2 Then             'SEGMENTAL BLOCO 1_2/2 WGS-84
+        If IDATUM = 2 Then             'WGS-84
             A = 6378137                'CALCULOS DE COORDENADAS: FONTE ''
             B = 6356752.31424518       'WWW.IGAC.GOV.CO/IGAC_WEB/DOWNLOAD/PAG/PUB_TECNICOS/ARTICULO(C).PDF''
 
         End If
 
-        If IDATUM = 3 Then             'SEGMENTAL BLOCO 1_2/2 SIRGAS2000
+        If IDATUM = 3 Then             'SIRGAS2000
             A = 6378137                'CALCULOS DE COORDENADAS: FONTE ''
             B = 6356752.31414036       'WWW.IGAC.GOV.CO/IGAC_WEB/DOWNLOAD/PAG/PUB_TECNICOS/ARTICULO(C).PDF''
 
@@ -828,14 +817,14 @@ Public Class FormCONVGEOUTM
         XUTMX = TXTUTMX.Text
         XUTMY = TXTUTMY.Text
 
-        VXGMS = TXTLOG.Text & "°" & TXTLOM.Text & "'" & CStr(TXTLOS.Text) & """" & " " & CStr(VVLONG)
+        VXGMS = TXTLOG.Text & "°" & TXTLOM.Text & "'" & TXTLOS.Text & """" & " " & CStr(VVLONG)
 
         RTCONV.Text = "--------------------" & vbCrLf
 
         RTCONV.Text = RTCONV.Text & "LONGITUDE = " & VXGMS & vbCrLf
         RTCONV.Text = RTCONV.Text & "UTM X  = " & TXTUTMX.Text & vbCrLf
 
-        VXGMS = TXTLAG.Text & "°" & TXTLAM.Text & "'" & CStr(TXTLAS.Text) & """" & " " & CStr(VVLAT)
+        VXGMS = TXTLAG.Text & "°" & TXTLAM.Text & "'" & TXTLAS.Text & """" & " " & CStr(VVLAT)
 
         RTCONV.Text = RTCONV.Text & "--------------------" & vbCrLf
         RTCONV.Text = RTCONV.Text & "LATITUDE = " & VXGMS & vbCrLf
@@ -1298,18 +1287,18 @@ Public Class FormCONVGEOUTM
     ' ////////////////////////////////////////////////////////////////////////////////////
 
     Private Sub ComboBox7_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ComboBox7.SelectedIndexChanged
-        Dim AVAL As Integer
+        Dim VVMC As Integer
 
         ' The meridian text is converted implicitly to Integer, so text that is not a number
         ' throws here.
-        AVAL = ComboBox7.Text
+        VVMC = ComboBox7.Text
         'LONG MERIDIANO CENTRAL NEGATIVO (-75 = 180 - 105   -93 = 180 - 273 )
         If ComboBox3.Text = "W" Then
-            AVAL = AVAL * -1
+            VVMC = VVMC * -1
         End If
 
         ' For example, 45 W gives Int(-7.5) + 31 = 23, and 45 E gives Int(7.5) + 31 = 38.
-        TXTFUSO.Text = Int(AVAL / 6) + 31
+        TXTFUSO.Text = Int(VVMC / 6) + 31
 
     End Sub
 End Class
