@@ -536,16 +536,9 @@ Public Class FormCONVGEOUTM
         Dim VXGMS As String
         Dim A As Double
         Dim B As Double
-        Dim K2 As Double
-        Dim K3 As Double
-        Dim K4 As Double
         Dim K5 As Double
         Dim K6 As Double
-        Dim K7 As Double
-        Dim K8 As Double
-        Dim K9 As Double
         Dim E As Double
-        Dim H As Double
         Dim J As Double
         Dim K1 As Double
         Dim N As Double
@@ -653,40 +646,30 @@ Public Class FormCONVGEOUTM
 
         End If
 
-        K2 = A
-        K4 = B
-
         'CALCULO DE ACHATAMENTO (E) E FLATENNING (1/E=F)=300; (E2)-(A2) E A/B=E=(A2-B2)/A=E^2 ; E2=1-(B/A) (B/A)=1-E2
 
-        K5 = (K2 - K4) / (K2)      'ACHATAMENTO DO ELIPSOIDE
+        K5 = (A - B) / (A)      'ACHATAMENTO DO ELIPSOIDE
 
-        K3 = K5
         ' K1 is the reciprocal flattening, about 298.257 for WGS-84. The geocentric block turns it
         ' back into f.
-        K1 = 1 / K3
+        K1 = 1 / K5
 
         'FLATENING RECIPROCO DE K5
-        K6 = (K2 * K4) ^ (1 / 2)   'RAIO MÉDIO (NÃO UTILIZADO)
+        K6 = (A * B) ^ (1 / 2)   'RAIO MÉDIO (NÃO UTILIZADO)
         'ESCALA
-        K7 = 0.9996                'FATOR DE ESCALA NO MERIDIAMO CENTRAL
+        E = 0.9996                 'FATOR DE ESCALA NO MERIDIAMO CENTRAL
 
         ' First eccentricity, used as Q in the conformal-latitude step.
-        K9 = Math.Sqrt(1 - (K4 / K2) ^ 2)
-
-        Q = K9
+        Q = Math.Sqrt(1 - (B / A) ^ 2)
 
         ' Third flattening n, the expansion variable of every series below.
-        H = (K2 - K4) / (K2 + K4)
-        J = H
+        J = (A - B) / (A + B)
 
         ' Rectifying radius A. It has the same expression as VVR in CALCULA_UTMGEO.
-        K8 = K2 / (1 + J) * (1 + (J ^ 2 * (1 / 4)) + (J ^ 4 * (1 / 64)) + (J ^ 6 * (1 / 256)) +
-                             (J ^ 8 * (25 / 16384)) + (J ^ 10 * (49 / 65536)))
-        E = K7
-        N = K8
+        N = A / (1 + J) * (1 + (J ^ 2 * (1 / 4)) + (J ^ 4 * (1 / 64)) + (J ^ 6 * (1 / 256)) +
+                            (J ^ 8 * (25 / 16384)) + (J ^ 10 * (49 / 65536)))
 
-        ' A2..A8 are the forward coefficients for orders 2 to 14. Only AA2..AA8 enter the sums
-        ' below.
+        ' A2..A8 are the forward coefficients for orders 2 to 14. Only these enter the sums below.
         A2 = (0.5 * (J) - (2 / 3) * (J) ^ 2 + (5 / 16) * (J) ^ 3 + (41 / 180) * (J) ^ 4 -
               (127 / 288) * (J) ^ 5 + (7891 / 37800) * (J) ^ 6 + (72161 / 387072) * (J) ^ 7 -
               (18975107 / 50803200) * (J) ^ 8 + (60193001 / 290304000) * (J) ^ 9 +
@@ -719,13 +702,6 @@ Public Class FormCONVGEOUTM
         A9 = (1.9151617577185567 * (J) ^ 8 - 10.187966742787667 * (J) ^ 9 +
               12.146370440639403 * (J) ^ 10)
 
-        Dim AA2 As Double = A2
-        Dim AA3 As Double = A3
-        Dim AA4 As Double = A4
-        Dim AA5 As Double = A5
-        Dim AA6 As Double = A6
-        Dim AA7 As Double = A7
-        Dim AA8 As Double = A8
 
         A10 = (3.468948309568494 * (J) ^ 9 - 19.886230919705614 * (J) ^ 10)
 
@@ -778,18 +754,18 @@ Public Class FormCONVGEOUTM
         ETALG = ASinH((Math.Sin(DLAM) / Math.Sqrt(LATGLT * LATGLT + (Math.Cos(DLAM) ^ 2))))
         ' Adds the series terms to xi' to get xi. Northing before the hemisphere step is k0 * A *
         ' xi.
-        LASTL = LASTG + (AA2 * Math.Sin(2 * LASTG) * Math.Cosh(2 * ETALG)) +
-                (AA3 * Math.Sin(4 * LASTG) * Math.Cosh(4 * ETALG)) + (AA4 * Math.Sin(6 * LASTG) * Math.Cosh(6 * ETALG)) +
-                (AA5 * Math.Sin(8 * LASTG) * Math.Cosh(8 * ETALG)) + (AA6 * Math.Sin(10 * LASTG) * Math.Cosh(10 * ETALG)) +
-                (AA7 * Math.Sin(12 * LASTG) * Math.Cosh(12 * ETALG)) +
-                (AA8 * Math.Sin(14 * LASTG) * Math.Cosh(14 * ETALG))
-        LALAL = (ETALG + (AA2 * Math.Cos(2 * LASTG) * Math.Sinh(2 * ETALG)) +
-                 (AA3 * Math.Cos(4 * LASTG) * Math.Sinh(4 * ETALG)) +
-                 (AA4 * Math.Cos(6 * LASTG) * Math.Sinh(6 * ETALG)) +
-                 (AA5 * Math.Cos(8 * LASTG) * Math.Sinh(8 * ETALG)) +
-                 (AA6 * Math.Cos(10 * LASTG) * Math.Sinh(10 * ETALG)) +
-                 (AA7 * Math.Cos(12 * LASTG) * Math.Sinh(12 * ETALG)) +
-                 (AA8 * Math.Cos(14 * LASTG) * Math.Sinh(14 * ETALG)))
+        LASTL = LASTG + (A2 * Math.Sin(2 * LASTG) * Math.Cosh(2 * ETALG)) +
+                (A3 * Math.Sin(4 * LASTG) * Math.Cosh(4 * ETALG)) + (A4 * Math.Sin(6 * LASTG) * Math.Cosh(6 * ETALG)) +
+                (A5 * Math.Sin(8 * LASTG) * Math.Cosh(8 * ETALG)) + (A6 * Math.Sin(10 * LASTG) * Math.Cosh(10 * ETALG)) +
+                (A7 * Math.Sin(12 * LASTG) * Math.Cosh(12 * ETALG)) +
+                (A8 * Math.Sin(14 * LASTG) * Math.Cosh(14 * ETALG))
+        LALAL = (ETALG + (A2 * Math.Cos(2 * LASTG) * Math.Sinh(2 * ETALG)) +
+                 (A3 * Math.Cos(4 * LASTG) * Math.Sinh(4 * ETALG)) +
+                 (A4 * Math.Cos(6 * LASTG) * Math.Sinh(6 * ETALG)) +
+                 (A5 * Math.Cos(8 * LASTG) * Math.Sinh(8 * ETALG)) +
+                 (A6 * Math.Cos(10 * LASTG) * Math.Sinh(10 * ETALG)) +
+                 (A7 * Math.Cos(12 * LASTG) * Math.Sinh(12 * ETALG)) +
+                 (A8 * Math.Cos(14 * LASTG) * Math.Sinh(14 * ETALG)))
 
         ' XUT is the distance from the central meridian and XUV the distance from the equator,
         ' both in metres.
