@@ -96,7 +96,7 @@ Public Class FormCONVGEOUTM
         ' XTIPO test below.
         LE_VAR_REGX()
 
-        If XTIPO = 1 Or XTIPO = 2 Then ' selecionar ponto - ParamÃ©tros dos pontos
+        If XTIPO = 1 Or XTIPO = 2 Then ' selecionar ponto - Paramétros dos pontos
 
             ICONV = 1
             ' Index 1 makes the handler hide this form and open FormCONVUTMGEO modally. The two
@@ -1144,7 +1144,7 @@ Public Class FormCONVGEOUTM
         ' RadDeg [Double] Ângulo em grau sexagesimal.
         '------------------------------------------------------------------------------
 
-        'Definé”¿es de variéveis locais
+        'Definições de variáveis locais
         Dim Sinal As Integer
 
         'DEGMMSS
@@ -1155,7 +1155,7 @@ Public Class FormCONVGEOUTM
         Sinal = Math.Sign(AngDeg)
 
         ' ///////////////////////////////////////////
-        'TRABALHA COM O MÉTICO DO ÂNGULO
+        'TRABALHA COM O MÓDULO DO ÂNGULO
         AngDeg = AngDeg * Sinal
 
         'DEFINE O VALOR DE PI()
@@ -1212,7 +1212,7 @@ Public Class FormCONVGEOUTM
         ' RadDeg [Double] Ângulo em grau sexagesimal.
         '------------------------------------------------------------------------------
 
-        'Definé”¿es de variéveis locais
+        'Definições de variáveis locais
         Dim Sinal As Integer
 
         'DEGMMSS
@@ -1224,7 +1224,7 @@ Public Class FormCONVGEOUTM
         'DEFINE O SINAL
         Sinal = Math.Sign(AngGMS)
         ' //////////////////////////////////////////////////////////////////////////////////////
-        'TRABALHA COM O MÉTICO DO ÂNGULO
+        'TRABALHA COM O MÓDULO DO ÂNGULO
         AngGMS = AngGMS * Sinal
         ' //////////////////////////////////////////////////////////////////////////////////////
         'CONVERTE O ÂNGULO ESCOLHIDO
