@@ -648,14 +648,14 @@ Public Class FormCONVGEOUTM
 
         'CALCULO DE ACHATAMENTO (E) E FLATENNING (1/E=F)=300; (E2)-(A2) E A/B=E=(A2-B2)/A=E^2 ; E2=1-(B/A) (B/A)=1-E2
 
-        K5 = (A - B) / (A)      'ACHATAMENTO DO ELIPSOIDE
+        K5 = (A - B) / (A)         'ACHATAMENTO DO ELIPSOIDE
 
         ' K1 is the reciprocal flattening, about 298.257 for WGS-84. The geocentric block turns it
         ' back into f.
         K1 = 1 / K5
 
         'FLATENING RECIPROCO DE K5
-        K6 = (A * B) ^ (1 / 2)   'RAIO MÉDIO (NÃO UTILIZADO)
+        K6 = (A * B) ^ (1 / 2)     'RAIO MÉDIO (NÃO UTILIZADO)
         'ESCALA
         E = 0.9996                 'FATOR DE ESCALA NO MERIDIAMO CENTRAL
 
@@ -701,7 +701,6 @@ Public Class FormCONVGEOUTM
 
         A9 = (1.9151617577185567 * (J) ^ 8 - 10.187966742787667 * (J) ^ 9 +
               12.146370440639403 * (J) ^ 10)
-
 
         A10 = (3.468948309568494 * (J) ^ 9 - 19.886230919705614 * (J) ^ 10)
 
@@ -888,7 +887,7 @@ Public Class FormCONVGEOUTM
 
         ' //////////////////////////////////////////////////////////////////////////////////////
         ' latitude => componentes de grau/minuto/segundo
-        XANGDEG = XXLATDEC              'lbllatguid = coordenada decimal
+        XANGDEG = XXLATDEC                 'lbllatguid = coordenada decimal
         ' XGRAU, XMIN and XSEG are the unsigned degree, minute and second parts. XSEG keeps five
         ' decimals so the packed form below keeps 1e-5 seconds.
         XGRAU = Math.Abs(Fix(XANGDEG))     'lbllatdec insere a coordenada decimal
@@ -903,7 +902,7 @@ Public Class FormCONVGEOUTM
         GR_SEGD = Val(XSEG).ToString
         GR_SEGD = Fix((Val(GR_SEGD) - (Fix(Val(GR_SEGG)))) * 100000).ToString.PadLeft(5, "0"c)
         ' longitude => componentes de grau/minuto/segundo
-        XANGDEG = XXLONDEC              'lblon = coordenada decimal
+        XANGDEG = XXLONDEC                 'lblon = coordenada decimal
         ' longitude => preenche com 2 '0'
         XGRAU = Math.Abs(Fix(XANGDEG))
         XMIN = Math.Abs(Fix((XANGDEG - Fix(XANGDEG)) * 60))
